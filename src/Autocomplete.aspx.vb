@@ -81,6 +81,7 @@ Public Class Details
         If _globalControlfunctions.CheckQuery(SelectQuery, "") <> String.Empty Then
             BuildInitialDesign()
             If Not IsPostBack And Request("fillRecordsInitially") = "True" Then
+                LoadGrid()
             End If
         Else
             Response.Write("Sql query provided is not valid")
