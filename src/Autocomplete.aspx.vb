@@ -74,7 +74,7 @@ Public Class Details
         If _visibleColumns = "N" Then _visibleColumns = ""
 
         If Not Request("connectionString") Is Nothing Then
-            _connectionString = Request("connectionString")
+            _connectionString = ConfigurationManager.ConnectionStrings(Request("connectionString")).ConnectionString
         End If
         _globalControlfunctions = New Pelravia.UserControls.GlobalControlFunctions()
 

@@ -12,6 +12,10 @@ Public Class RecordSelectorTests
         browser.Open("Query=update Customers set Name = 'x'")
         Assert.Contains("Sql query provided is not valid", browser.Html)
         Assert.DoesNotContain("uxSearch", browser.Html)
+        ' A connection is taken from the address by its name in web.config alone.
+        browser.Open("connectionString=Records")
+        Assert.Contains("uxFieldValue0", browser.Html)
+        Assert.ThrowsAny(Of Exception)(Sub() browser.Open("connectionString=Data Source=|DataDirectory|Records.db"))
     End Sub
 
     <Fact>
