@@ -238,7 +238,7 @@ Public Class Details
 
                                     Case "decimal", "int32"
                                         filterstring.Append(" = " & Str(Val(CType(.Rows(j).Cells(i).Controls(0), TextBox).Text)))
-                                    Case "datetime"
+                                    Case Else ' datetime and the other types: the text as typed
                                         filterstring.Append(" = '" & Replace(CType(.Rows(j).Cells(i).Controls(0), TextBox).Text, "'", "''") & "'")
 
 

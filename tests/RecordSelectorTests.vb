@@ -31,6 +31,10 @@ Public Class RecordSelectorTests
         browser.Open()
         browser.Post("uxFieldValue3=2024-01-15", "uxSearch=Search")
         Assert.Equal({"Alice", "Albert"}, browser.Column("Name"))
+        ' A column of another type (Int64 here) is compared with the text as typed.
+        browser.Open("Query=select cast(Id as bigint) as Id, Name from Customers")
+        browser.Post("uxFieldValue0=3", "uxSearch=Search")
+        Assert.Equal({"Albert"}, browser.Column("Name"))
         ' The query's own WHERE and ORDER BY stand beside the criteria.
         browser.Open("Query=select Id, Name from Customers where Amount > 100 order by Name")
         browser.Post("uxFieldValue1=Al", "uxSearch=Search")
