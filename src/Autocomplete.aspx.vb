@@ -355,7 +355,7 @@ Public Class Details
                             .DataField = column.ColumnName
                             .HeaderText = column.ColumnName
                             .HeaderStyle.HorizontalAlign = HorizontalAlign.Center
-                            .HtmlEncode = False
+                            .HtmlEncode = True
                             If column.DataType.Name.ToLower() = "datetime" Then
                                 .HtmlEncode = False
                                 .DataFormatString = "{0:dd-MMM-yyyy}"
@@ -403,7 +403,7 @@ Public Class Details
             If Not Me.uxGrid.Columns(j).Visible Then
                 rowText = rowText + uxGrid.DataKeys(e.NewSelectedIndex)(Array.IndexOf(uxGrid.DataKeyNames, Me.uxGrid.Columns(j).HeaderText.ToLower())).ToString()
             Else
-                rowText = rowText + uxGrid.Rows(e.NewSelectedIndex).Cells(j).Text
+                rowText = rowText + HttpUtility.HtmlDecode(uxGrid.Rows(e.NewSelectedIndex).Cells(j).Text.Replace("&nbsp;", ""))
             End If
             rowText = rowText.Replace("&nbsp;", "")
             sb.Append(rowText)
@@ -426,9 +426,9 @@ Public Class Details
             Dim notarization As String = "<script language='javascript' type='text/javascript'>CloseFormOK();</script>"
             ClientScript.RegisterStartupScript(Page.GetType(), "PopupScript", notarization)
         Else
-            uxdatatextfield.Text = firstValue
-            uxdatavaluefield.Text = secondValue
-            Dim noautopostback As String = "<script language='javascript' type='text/javascript'>nopostback('" & uxdatatextfield.Text & "','" & uxdatavaluefield.Text & "');</script>"
+            uxdatatextfield.Text = HttpUtility.HtmlEncode(firstValue)
+            uxdatavaluefield.Text = HttpUtility.HtmlEncode(secondValue)
+            Dim noautopostback As String = "<script language='javascript' type='text/javascript'>nopostback('" & HttpUtility.JavaScriptStringEncode(firstValue) & "','" & HttpUtility.JavaScriptStringEncode(secondValue) & "');</script>"
             ClientScript.RegisterStartupScript(Page.GetType(), "PopupScript", noautopostback)
         End If
 

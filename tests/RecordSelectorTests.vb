@@ -77,6 +77,13 @@ Public Class RecordSelectorTests
         Assert.Equal("2", browser.Label("uxdatavaluefield"))
         Assert.Contains("nopostback('Alan','2');", browser.Html)
         Assert.Contains("window.returnValue = value + ""|"" + text;", browser.Html)
+        ' A value is encoded for the grid, the label and the script.
+        browser.Open()
+        browser.Post("uxFieldValue0=14", "uxSearch=Search")
+        Assert.Equal({"O&#39;Brien &amp; Sons"}, browser.Column("Name"))
+        browser.Post("uxGrid$ctl02$ctl00.x=1", "uxGrid$ctl02$ctl00.y=1")
+        Assert.Equal("O&#39;Brien &amp; Sons", browser.Label("uxdatatextfield"))
+        Assert.Contains("nopostback('O\u0027Brien & Sons','14');", browser.Html)
         browser.Open("autoPostBack=True")
         browser.Post("uxFieldValue1=Al", "uxSearch=Search")
         browser.Post("uxGrid$ctl03$ctl00.x=1", "uxGrid$ctl03$ctl00.y=1")
@@ -101,7 +108,7 @@ Public Class RecordSelectorTests
         browser.Post("uxMaxRowCount=", "uxSearch=Search")
         Assert.Equal(10, browser.Column("Name").Length)
         browser.Post("__EVENTTARGET=uxGrid", "__EVENTARGUMENT=Page$2")
-        Assert.Equal({"Ivan", "Judy", "Karl"}, browser.Column("Name"))
+        Assert.Equal({"Ivan", "Judy", "Karl", "O&#39;Brien &amp; Sons"}, browser.Column("Name"))
     End Sub
 
     <Fact>
