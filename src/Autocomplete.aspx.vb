@@ -161,7 +161,7 @@ Public Class Details
                             .Rows(.Rows.Count - 1).Cells(.Rows(.Rows.Count - 1).Cells.Count - 1).Width = 170
 
                             Select Case (Column.DataType.Name.ToLower())
-                                Case "numeric", "decimal", "int"
+                                Case "numeric", "decimal", "int32"
                                     Dim validator As New Control()
                                     validator = uxValidationPlaceHolder.FindControl(count & "RegExp")
                                     If validator Is Nothing Then
@@ -234,7 +234,7 @@ Public Class Details
                                 Select Case CType(.Rows(j).Cells(i).Controls(0), TextBox).Attributes("1").ToString().ToLower()
 
                                     Case "string"
-                                        filterstring.Append(" like '" & Replace(CType(.Rows(j).Cells(i).Controls(0), TextBox).Text, "'", "`") & "%'")
+                                        filterstring.Append(" like '" & Replace(CType(.Rows(j).Cells(i).Controls(0), TextBox).Text, "'", "''") & "%'")
 
                                     Case "decimal", "int32"
                                         filterstring.Append(" = " & Str(Val(CType(.Rows(j).Cells(i).Controls(0), TextBox).Text)))
