@@ -81,7 +81,7 @@ Public Class Details
         If _globalControlfunctions.CheckQuery(SelectQuery, "") <> String.Empty Then
             BuildInitialDesign()
             If Not IsPostBack And Request("fillRecordsInitially") = "True" Then
-                LoadGrid()
+                uxSearch_Click(Me, EventArgs.Empty)
             End If
         Else
             Response.Write("Sql query provided is not valid")

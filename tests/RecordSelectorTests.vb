@@ -124,7 +124,8 @@ Public Class RecordSelectorTests
     Public Sub FillRecordsInitially_ListsTheRowsOnOpening()
         Dim browser As New Browser()
         browser.Open("fillRecordsInitially=True")
-        Assert.Equal({"Alice", "Alan", "Albert", "Bob", "Carla", "Dmitri", "Eve", "Frank", "Grace", "Heidi"}, browser.Column("Name"))
+        Assert.Equal({"Alice", "Alan", "Albert", "Bob", "Carla"}, browser.Column("Name"))
+        Assert.Equal("9 more records are there.", browser.Label("uxMoreRecords"))
     End Sub
 
     <Fact>
