@@ -1,9 +1,9 @@
 Imports System
 Imports System.Data
 Imports System.Web
-Imports Pelravia.Practices.EnterpriseLibrary.Data
+Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Data.Common
-Imports Pelravia.Practices.EnterpriseLibrary.Data.Sql
+Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 Imports System.Text
 Imports System.Web.UI
 Imports System.Web.UI.WebControls

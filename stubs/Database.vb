@@ -1,7 +1,7 @@
-' Stand-in for the data-access library's Database class, which can't be had here. It takes the place
+' Stand-in for Enterprise Library's Database class, which can't be had here. It takes the place
 ' of the SQL Server that the pages' T-SQL was written for by handing the SQL on to SQLite through
 ' Mono.Data.Sqlite. Only the members that the pages call are here.
-Namespace Pelravia.Practices.EnterpriseLibrary.Data
+Namespace Microsoft.Practices.EnterpriseLibrary.Data
     Public Class Database
         Private ReadOnly _connectionString As String
 

@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 Imports System.Drawing
-Imports Pelravia.Practices.EnterpriseLibrary.Data
+Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports System.Web.UI.HtmlControls
