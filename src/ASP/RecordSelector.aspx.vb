@@ -83,10 +83,9 @@ Public Class usercontrols_recordselector_aspx
         labelControl.ApplyStyleSheetSkin(Me)
         labelControl.ID = "uxTitle"
         labelControl.Font.Bold = True
-        Dim labelFont As FontInfo = labelControl.Font
         Dim fontNames(0) As String
         fontNames(0) = "Tahoma"
-        labelFont.Names = fontNames
+        labelControl.Font.Names = fontNames
         labelControl.Font.Size = FontUnit.Smaller
         labelControl.Text = "Label"
         Return labelControl
@@ -108,11 +107,9 @@ Public Class usercontrols_recordselector_aspx
         buttonControl.ApplyStyleSheetSkin(Me)
         buttonControl.ID = "uxSearch"
         buttonControl.Text = "Search"
-        Dim widthTarget As Button = buttonControl
         ' All three buttons share this 70-pixel width and the same colours, so they line up in the
         ' row.
-        Dim buttonWidth As New Unit(70.0R, UnitType.Pixel)
-        widthTarget.Width = buttonWidth
+        buttonControl.Width = Unit.Pixel(70)
         buttonControl.BackColor = Color.FromArgb(30, 80, 196)
         buttonControl.Font.Bold = True
         buttonControl.ForeColor = Color.White
@@ -126,9 +123,7 @@ Public Class usercontrols_recordselector_aspx
         buttonControl.ApplyStyleSheetSkin(Me)
         buttonControl.ID = "uxClear"
         buttonControl.Text = "Clear"
-        Dim widthTarget As Button = buttonControl
-        Dim buttonWidth As New Unit(70.0R, UnitType.Pixel)
-        widthTarget.Width = buttonWidth
+        buttonControl.Width = Unit.Pixel(70)
         buttonControl.BackColor = Color.FromArgb(30, 80, 196)
         buttonControl.Font.Bold = True
         buttonControl.ForeColor = Color.White
@@ -142,9 +137,7 @@ Public Class usercontrols_recordselector_aspx
         buttonControl.ApplyStyleSheetSkin(Me)
         buttonControl.ID = "uxClose"
         buttonControl.Text = "Close"
-        Dim widthTarget As Button = buttonControl
-        Dim buttonWidth As New Unit(70.0R, UnitType.Pixel)
-        widthTarget.Width = buttonWidth
+        buttonControl.Width = Unit.Pixel(70)
         ' Returning false stops the postback, so closing the pop-up never reaches the server.
         buttonControl.OnClientClick = "window.close();return false;"
         buttonControl.BackColor = Color.FromArgb(30, 80, 196)
@@ -162,9 +155,7 @@ Public Class usercontrols_recordselector_aspx
         ' At most two characters can be typed, so the largest accepted count is 99. A minus sign
         ' can still get through, as in "-1".
         textBoxControl.MaxLength = 2
-        Dim widthTarget As TextBox = textBoxControl
-        Dim boxWidth As New Unit(24.0R, UnitType.Pixel)
-        widthTarget.Width = boxWidth
+        textBoxControl.Width = Unit.Pixel(24)
         DirectCast(textBoxControl, IAttributeAccessor).SetAttribute("Style", "text-align: right;")
         ' Five rows are shown until the user changes the count.
         textBoxControl.Text = "5"
@@ -277,17 +268,14 @@ Public Class usercontrols_recordselector_aspx
         ' changing pages throws.
         gridControl.AllowPaging = True
         gridControl.AutoGenerateColumns = False
-        Dim widthTarget As GridView = gridControl
-        Dim gridWidth As New Unit(576.0R, UnitType.Pixel)
-        widthTarget.Width = gridWidth
-        Dim keysTarget As GridView = gridControl
+        gridControl.Width = Unit.Pixel(576)
         ' An upper bound of 1 gives two key names.
         Dim keyNames(1) As String
         keyNames(0) = "Id"
         keyNames(1) = "Name"
         ' The bound data must have Id and Name columns, or binding throws. Each row's values are
         ' then available through DataKeys.
-        keysTarget.DataKeyNames = keyNames
+        gridControl.DataKeyNames = keyNames
         __BuildControl__control4(gridControl.HeaderStyle)
         __BuildControl__control5(gridControl.Columns)
         Return gridControl
