@@ -106,7 +106,7 @@ Public Class Details
                 db = New Database(ConfigManager.ConnectionStringName)
             End If
 
-            If _selectQuery.ToString() <> String.Empty Then
+            If _selectQuery <> String.Empty Then
                 uxTitle.Text = "Enter the search criteria."
                 uxTitle.Width = 300
             Else
@@ -150,7 +150,7 @@ Public Class Details
 
                             With textbox
                                 .ID = "uxFieldValue" + CType(count, String)
-                                .Attributes.Add("0", Column.ColumnName.ToString())
+                                .Attributes.Add("0", Column.ColumnName)
                                 .Attributes.Add("1", Column.DataType.Name)
                                 .Width = 150
                             End With
@@ -162,8 +162,7 @@ Public Class Details
 
                             Select Case (Column.DataType.Name.ToLower())
                                 Case "numeric", "decimal", "int32"
-                                    Dim validator As New Control()
-                                    validator = uxValidationPlaceHolder.FindControl(count & "RegExp")
+                                    Dim validator As Control = uxValidationPlaceHolder.FindControl(count & "RegExp")
                                     If validator Is Nothing Then
                                         Dim regularValidator As New RegularExpressionValidator()
 
@@ -229,9 +228,9 @@ Public Class Details
                                     filterstring.Append(" and ")
                                 End If
                                 filterstring.Append("a.")
-                                filterstring.Append("[" + CType(.Rows(j).Cells(i).Controls(0), TextBox).Attributes("0").ToString() + "]")
+                                filterstring.Append("[" + CType(.Rows(j).Cells(i).Controls(0), TextBox).Attributes("0") + "]")
 
-                                Select Case CType(.Rows(j).Cells(i).Controls(0), TextBox).Attributes("1").ToString().ToLower()
+                                Select Case CType(.Rows(j).Cells(i).Controls(0), TextBox).Attributes("1").ToLower()
 
                                     Case "string"
                                         filterstring.Append(" like '" & Replace(CType(.Rows(j).Cells(i).Controls(0), TextBox).Text, "'", "''") & "%'")
@@ -393,7 +392,6 @@ Public Class Details
     End Sub
     Protected Sub uxGrid_SelectedIndexChanging(ByVal sender As Object, ByVal e As GridViewSelectEventArgs) Handles uxGrid.SelectedIndexChanging
         Dim sb As New StringBuilder()
-        Dim i As Integer = 0
         Dim results() As String = Split(Request("datafields"), "|")
         Dim firstValue As String = ""
         Dim secondValue As String = ""
