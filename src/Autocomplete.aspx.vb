@@ -421,8 +421,8 @@ Public Class Details
         If Request("autoPostBack").Trim() = "True" Then
             Session.Add(_rowReturned, sb.ToString())
             Session.Add(_dataFieldsReturned, secondValue + "|" + firstValue)
-            Dim notarization As String = "<script language='javascript' type='text/javascript'>CloseFormOK();</script>"
-            ClientScript.RegisterStartupScript(Page.GetType(), "PopupScript", notarization)
+            Dim autopostback As String = "<script language='javascript' type='text/javascript'>CloseFormOK();</script>"
+            ClientScript.RegisterStartupScript(Page.GetType(), "PopupScript", autopostback)
         Else
             uxdatatextfield.Text = HttpUtility.HtmlEncode(firstValue)
             uxdatavaluefield.Text = HttpUtility.HtmlEncode(secondValue)
